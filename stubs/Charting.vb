@@ -13,7 +13,6 @@ Namespace System.Windows.Forms.DataVisualization.Charting
     End Enum
 
     Public Enum ChartColorPalette
-        None
         BrightPastel
     End Enum
 
@@ -30,7 +29,7 @@ Namespace System.Windows.Forms.DataVisualization.Charting
         Public ReadOnly Property Legends As New Collection(Of Legend)
         Public ReadOnly Property Series As New Collection(Of Series)
         Public ReadOnly Property Titles As New Collection(Of Title)
-        Public Property Palette As ChartColorPalette = ChartColorPalette.BrightPastel
+        Public Property Palette As ChartColorPalette
         Public Property BorderlineColor As Color
         Public Property BorderlineDashStyle As ChartDashStyle
         Public Property BorderlineWidth As Integer = 1

@@ -9,9 +9,6 @@ Imports System.Windows.Forms
 Namespace NORVORA.J2Dialogue
     Public Module modDialogues
         Public Enum DialogueIcon
-            None
-            Information
-            Warning
             [Error]
         End Enum
 
@@ -24,9 +21,6 @@ End Namespace
 Namespace NORVORA.J2Errors
     Public Class myAppException
         Inherits Exception
-        Public Sub New(sMessage As String)
-            MyBase.New(sMessage)
-        End Sub
     End Class
 End Namespace
 
