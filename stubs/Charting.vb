@@ -63,21 +63,22 @@ Namespace System.Windows.Forms.DataVisualization.Charting
             Dim oAxis = If(ChartAreas.FirstOrDefault, New ChartArea).AxisX
             Dim dMin = If(Double.IsNaN(oAxis.Minimum), aPoints.Min(Function(o) o.Point.XValue) - 1, oAxis.Minimum)
             Dim dMax = If(Double.IsNaN(oAxis.Maximum), aPoints.Max(Function(o) o.Point.XValue) + 1, oAxis.Maximum)
-            Dim dTop = aPoints.GroupBy(Function(o) New With {Key .X = o.Point.XValue, Key .G = fGroup(o.Series)}).
-                Max(Function(g) g.Sum(Function(o) Math.Max(o.Point.YValues(0), 0)))
+            Dim dStacked As New Dictionary(Of String, Double)
+            Dim aBars = aPoints.Select(Function(o)
+                                           Dim sKey = o.Point.XValue & "|" & fGroup(o.Series)
+                                           Dim dBase = If(dStacked.ContainsKey(sKey), dStacked(sKey), 0)
+                                           dStacked(sKey) = dBase + Math.Max(o.Point.YValues(0), 0)
+                                           Return New With {o.Series, o.Point, .Base = dBase, .Top = dStacked(sKey)}
+                                       End Function).ToList
+            Dim dTop = dStacked.Values.Max
             If dTop <= 0 OrElse dMax <= dMin Then Return
             Dim oArea As New RectangleF(10, iTop + 10, Width - 20, Height - iTop - 20)
             Dim dSlot = oArea.Width / (dMax - dMin), dBar = dSlot * 0.8 / aGroups.Count
-            Dim dStacked As New Dictionary(Of String, Double)
-            For Each o In aPoints
-                Dim sKey = o.Point.XValue & "|" & fGroup(o.Series)
-                Dim dBase = If(dStacked.ContainsKey(sKey), dStacked(sKey), 0)
-                dStacked(sKey) = dBase + Math.Max(o.Point.YValues(0), 0)
+            For Each o In aBars
                 Dim sngX = CSng(oArea.Left + (o.Point.XValue - dMin) * dSlot - dSlot * 0.4 + fGroup(o.Series) * dBar)
-                Dim sngTop = CSng(oArea.Bottom - dStacked(sKey) / dTop * oArea.Height)
                 Dim oColour = If(o.Series.Color.IsEmpty, aPalette(Series.IndexOf(o.Series) Mod aPalette.Length), o.Series.Color)
                 Using oBrush As New SolidBrush(oColour)
-                    e.Graphics.FillRectangle(oBrush, sngX, sngTop, CSng(dBar), CSng((dStacked(sKey) - dBase) / dTop * oArea.Height))
+                    e.Graphics.FillRectangle(oBrush, sngX, CSng(oArea.Bottom - o.Top / dTop * oArea.Height), CSng(dBar), CSng((o.Top - o.Base) / dTop * oArea.Height))
                 End Using
             Next
         End Sub
