@@ -59,8 +59,8 @@ Public Class ucPIMonthlySales
     Public Sub RefreshDashboardItemObject() Implements iDashboardItem.Refresh
         Try
             ' Two series per year: even index holds the full-year months, odd index the current
-            ' month-to-date. With 2 years that is series 0-1 for 2020 and 2-3 for 2019.
-            Dim iNow As Integer = 2020
+            ' month-to-date. With 2 years that is series 0-1 for this year and 2-3 for last year.
+            Dim iNow As Integer = myGetDate.Year
             Dim iYears As Integer = 2
             Dim iSeriesCount As Integer = iYears * 2
             Dim oColour As Drawing.Color

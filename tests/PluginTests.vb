@@ -7,7 +7,7 @@ Imports Xunit
 
 ''' <summary>The plug-in's jobs, called as the host calls them.</summary>
 Public Class PluginTests
-    Private Shared ReadOnly iMonth As Integer = Date.Today.Month
+    Private Shared ReadOnly iMonth As Integer = Date.Today.Month, iOther As Integer = iMonth Mod 12 + 1, iYear As Integer = Date.Today.Year
 
     ''' <summary>A plug-in whose host answers Get "General" with sXML and keeps each saved value.</summary>
     Private Shared Function HostedPlugin(sXML As String, Optional aSaved As List(Of String) = Nothing) As ucPIMonthlySales
@@ -29,10 +29,10 @@ Public Class PluginTests
             oCommand.CommandText = File.ReadAllText("schema.sql") & "INSERT INTO TranCode VALUES ('INV', 'Y'), ('MEM', 'N');"
             oCommand.ExecuteNonQuery()
             oCommand.CommandText = "INSERT INTO TranHead VALUES (@code, @date, @ledger, @value)"
-            For Each oRow In {Tuple.Create("INV", New Date(2020, 3, 10), "S", 100.5D), Tuple.Create("INV", New Date(2020, 3, 20), "S", 50D),
-                              Tuple.Create("INV", New Date(2019, 11, 5), "S", 30D), Tuple.Create("INV", New Date(2020, iMonth, 1), "S", 7D),
-                              Tuple.Create("INV", New Date(2019, iMonth, 1), "S", 9D), Tuple.Create("MEM", New Date(2020, 3, 11), "S", 1000D),
-                              Tuple.Create("INV", New Date(2020, 3, 12), "P", 2000D), Tuple.Create("INV", New Date(2018, 3, 12), "S", 4000D)}
+            For Each oRow In {Tuple.Create("INV", New Date(iYear, iOther, 10), "S", 100.5D), Tuple.Create("INV", New Date(iYear, iOther, 20), "S", 50D),
+                              Tuple.Create("INV", New Date(iYear - 1, iOther, 5), "S", 30D), Tuple.Create("INV", New Date(iYear, iMonth, 1), "S", 7D),
+                              Tuple.Create("INV", New Date(iYear - 1, iMonth, 1), "S", 9D), Tuple.Create("MEM", New Date(iYear, iOther, 11), "S", 1000D),
+                              Tuple.Create("INV", New Date(iYear, iOther, 12), "P", 2000D), Tuple.Create("INV", New Date(iYear - 2, iOther, 12), "S", 4000D)}
                 oCommand.Parameters.Clear()
                 oCommand.Parameters.AddWithValue("@code", oRow.Item1)
                 oCommand.Parameters.AddWithValue("@date", oRow.Item2)
@@ -98,14 +98,14 @@ Public Class PluginTests
     Public Sub Refresh_ChartsCountedSalesByMonth_WithMonthToDateStacked()
         Dim oChart = Assert.IsType(Of Chart)(RefreshedPlugin().GetDashboardItemObject)
         Dim aExpected = {New Double(11) {}, New Double(11) {}, New Double(11) {}, New Double(11) {}}
-        aExpected(0)(2) += 150.5 : aExpected(0)(iMonth - 1) += 7 : aExpected(1)(iMonth - 1) = 7
-        aExpected(2)(10) += 30 : aExpected(2)(iMonth - 1) += 9 : aExpected(3)(iMonth - 1) = 9
+        aExpected(0)(iOther - 1) += 150.5 : aExpected(0)(iMonth - 1) += 7 : aExpected(1)(iMonth - 1) = 7
+        aExpected(2)(iOther - 1) += 30 : aExpected(2)(iMonth - 1) += 9 : aExpected(3)(iMonth - 1) = 9
         Assert.Equal(4, oChart.Series.Count)
         For i = 0 To 3
             Assert.Equal(aExpected(i), oChart.Series(i).Points.Select(Function(p) p.YValues(0)).ToArray)
-            Assert.Equal(If(i < 2, "2020 Stack", "2019 Stack"), oChart.Series(i).GetCustomProperty("StackedGroupName"))
+            Assert.Equal((iYear - i \ 2) & " Stack", oChart.Series(i).GetCustomProperty("StackedGroupName"))
         Next
-        Assert.Equal({"2020", "2019"}, {oChart.Series(0).LegendText, oChart.Series(2).LegendText})
+        Assert.Equal({iYear.ToString, (iYear - 1).ToString}, {oChart.Series(0).LegendText, oChart.Series(2).LegendText})
     End Sub
 
     <Fact>
