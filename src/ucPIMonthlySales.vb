@@ -101,8 +101,8 @@ Public Class ucPIMonthlySales
                 'Get Current Month Sales Data for that Year
                 oColour = J2Graphics.modGraphics.Dilute(Chart1.Series(I * 2 + 0).Color, 50)
                 ' Runs from the 1st of today's month to today's day, but in the year being
-                ' charted, so each year's month-to-date covers the same span.
-                Dim dSeriesMonthData = GetSeriesData(New Date(iNow - I, myGetDate.Month, 1), New Date(iNow - I, myGetDate.Month, myGetDate.Day))
+                ' charted, so each year's month-to-date covers the same span (to the 28th for 29 February).
+                Dim dSeriesMonthData = GetSeriesData(New Date(iNow - I, myGetDate.Month, 1), New Date(iNow - I, myGetDate.Month, Math.Min(myGetDate.Day, Date.DaysInMonth(iNow - I, myGetDate.Month))))
                 SetSeriesPoints(Chart1.Series(I * 2 + 1), dSeriesMonthData, Nothing, oColour)
             Next
 
