@@ -92,6 +92,7 @@ Public Class ucPIMonthlySales
             Next
 
             Dim ArrayChartColours = Chart1.Palette
+            Chart1.ApplyPaletteColors()
 
             For I = 0 To iYears - 1
                 'Get Sales Data for all the Months in that Year

@@ -49,6 +49,13 @@ Namespace System.Windows.Forms.DataVisualization.Charting
         Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
 
+        ''' <summary>Gives each series without a colour the palette colour it would be painted in.</summary>
+        Public Sub ApplyPaletteColors()
+            For Each oSeries In Series.Where(Function(s) s.Color.IsEmpty)
+                oSeries.Color = aPalette(Series.IndexOf(oSeries) Mod aPalette.Length)
+            Next
+        End Sub
+
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             MyBase.OnPaint(e)
             Dim iTop = 0
