@@ -51,10 +51,14 @@ Namespace System.Windows.Forms.DataVisualization.Charting
 
         ''' <summary>Gives each series without a colour the palette colour it would be painted in.</summary>
         Public Sub ApplyPaletteColors()
-            For Each oSeries In Series.Where(Function(s) s.Color.IsEmpty)
-                oSeries.Color = aPalette(Series.IndexOf(oSeries) Mod aPalette.Length)
+            For Each oSeries In Series
+                oSeries.Color = PaintedColour(oSeries)
             Next
         End Sub
+
+        Private Function PaintedColour(oSeries As Series) As Color
+            Return If(oSeries.Color.IsEmpty, aPalette(Series.IndexOf(oSeries) Mod aPalette.Length), oSeries.Color)
+        End Function
 
         Protected Overrides Sub OnPaint(e As PaintEventArgs)
             MyBase.OnPaint(e)
@@ -83,8 +87,7 @@ Namespace System.Windows.Forms.DataVisualization.Charting
             Dim dSlot = oArea.Width / (dMax - dMin), dBar = dSlot * 0.8 / aGroups.Count
             For Each o In aBars
                 Dim sngX = CSng(oArea.Left + (o.Point.XValue - dMin) * dSlot - dSlot * 0.4 + fGroup(o.Series) * dBar)
-                Dim oColour = If(o.Series.Color.IsEmpty, aPalette(Series.IndexOf(o.Series) Mod aPalette.Length), o.Series.Color)
-                Using oBrush As New SolidBrush(oColour)
+                Using oBrush As New SolidBrush(PaintedColour(o.Series))
                     e.Graphics.FillRectangle(oBrush, sngX, CSng(oArea.Bottom - o.Top / dTop * oArea.Height), CSng(dBar), CSng((o.Top - o.Base) / dTop * oArea.Height))
                 End Using
             Next
