@@ -91,7 +91,6 @@ Public Class ucPIMonthlySales
                 SetChartTypeAndGroup(Chart1.Series(iYear * 2 + 1), sGroupName)
             Next
 
-            Dim ArrayChartColours = Chart1.Palette
             Chart1.ApplyPaletteColors()
 
             For I = 0 To iYears - 1

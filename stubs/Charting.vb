@@ -12,10 +12,6 @@ Namespace System.Windows.Forms.DataVisualization.Charting
         Solid
     End Enum
 
-    Public Enum ChartColorPalette
-        BrightPastel
-    End Enum
-
     Public Enum SeriesChartType
         Column
         StackedColumn
@@ -29,7 +25,6 @@ Namespace System.Windows.Forms.DataVisualization.Charting
         Public ReadOnly Property Legends As New Collection(Of Legend)
         Public ReadOnly Property Series As New Collection(Of Series)
         Public ReadOnly Property Titles As New Collection(Of Title)
-        Public Property Palette As ChartColorPalette
         Public Property BorderlineColor As Color
         Public Property BorderlineDashStyle As ChartDashStyle
         Public Property BorderlineWidth As Integer = 1
