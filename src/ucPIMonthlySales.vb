@@ -34,7 +34,6 @@ Public Class ucPIMonthlySales
 
     Public Function SerializeDashboardItem() As XElement Implements iDashboardItem.SerializeDashboardItem
         Dim xeRoot As New XElement(XName.Get("Root"))
-        xeRoot.Add("")
 
         Dim oDBC As DataVisualization.Charting.ChartSerializer = Me.Chart1.Serializer
         Using oMs As New MemoryStream
